@@ -23,7 +23,7 @@ Public Class Form1
             mailKey.SetValue(Nothing, String.Format("""{0}\gAttach.exe"" /mailto ""%1""", My.Application.Info.DirectoryPath))
 
             'remove (ifexists)
-            mailKey = My.Computer.Registry.ClassesRoot.CreateSubKey("Software\Classes")
+            mailKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Classes")
             If Not mailKey Is Nothing Then
                 If Not mailKey.OpenSubKey("mailto") Is Nothing Then
                     mailKey.DeleteSubKeyTree("mailto")
@@ -31,7 +31,7 @@ Public Class Form1
             End If
 
             'remove
-            mailKey = My.Computer.Registry.ClassesRoot.CreateSubKey("Software\Microsoft\Windows\Shell\Associations\UrlAssociations")
+            mailKey = My.Computer.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Windows\Shell\Associations\UrlAssociations")
             If Not mailKey Is Nothing Then
                 If Not mailKey.OpenSubKey("mailto") Is Nothing Then
                     mailKey.DeleteSubKeyTree("mailto")
