@@ -263,7 +263,7 @@ Public Class Message
         End If
 
         'Grab "cc" recipients, if any
-        m = Regex.Match(mailto, "cc=(?<cc>[^&]*)", RegexOptions.IgnoreCase)
+        m = Regex.Match(mailto, "[?&]cc=(?<cc>[^&]*)", RegexOptions.IgnoreCase)
         If m.Success Then
             RunSettings.WriteLog("Found ""cc"" recipients.")
             strTemp = m.Groups("cc").Value.Replace(",", ";")

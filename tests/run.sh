@@ -1,0 +1,8 @@
+#!/bin/sh
+# Builds both programs, the stand-ins and the tests, and runs the tests under Mono and Xvfb,
+# with the user's options and registry kept in a fresh home folder.
+set -e
+cd "$(dirname "$0")/.."
+dotnet build gAttach.slnx
+runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+HOME=$(mktemp -d) xvfb-run -a mono "$runner" tests/bin/gAttach.Tests.dll
