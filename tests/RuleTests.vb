@@ -72,7 +72,7 @@ Public Class RuleTests
     <Fact()> _
     Public Sub MessageXmlRefusesBadAddressesAndAttachmentsBeforeAnyPost()
         writeMessage("<to><name>Ann</name><email>not an address</email></to>", "Hi")
-        Assert.Contains("not an address", Assert.Throws(Of gAttach.ManagedException)(Function() New gAttach.Message()).Message)
+        Assert.Equal(String.Format(resourceText("EmailNotValid"), "not an address"), Assert.Throws(Of gAttach.ManagedException)(Function() New gAttach.Message()).Message)
 
         writeMessage("<to><email>ann@example.com</email></to>", "Hi", "/no/such/file.txt")
         Assert.StartsWith(resourceText("UnableToFindAttachment"), Assert.Throws(Of gAttach.ManagedException)(Function() New gAttach.Message()).Message)

@@ -8,7 +8,7 @@ Public Module RunSettings
     End Enum
 
     Private Const OptionsKey As String = "Software\gAttach"
-    Public Const FirefoxExtension As String = "rcbn@gattach.xpi"
+    Private Const FirefoxExtension As String = "rcbn@gattach.xpi"
     Public ReadOnly LogFile As String = Path.Combine(Path.GetTempPath(), "gAttach.log")
 
     'The user's options
