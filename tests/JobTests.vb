@@ -74,7 +74,7 @@ Public Class JobTests
 
         Dim id As String = ServiceFixture.ReadWhenThere(Path.Combine(run, "browser.txt")).Trim.Replace("https://mail.google.com/mail/#drafts/", "")
         Assert.Equal("Ann Example <ann@example.com>; ", ServiceFixture.Draft(id, "to"))
-        Assert.Equal("bob@example.org; ", ServiceFixture.Draft(id, "cc"))
+        Assert.Equal("bob@example.museum; ", ServiceFixture.Draft(id, "cc"))
         Assert.Equal("Two files", ServiceFixture.Draft(id, "subject"))
         Assert.Equal(File.ReadAllText(Path.Combine(ServiceFixture.Root, "stubs", "sample", "report.txt")), ServiceFixture.Draft(id, Path.Combine("files", "report.txt")))
         Assert.True(File.Exists(Path.Combine(ServiceFixture.Store, id, "files", "notes.txt")))

@@ -60,9 +60,9 @@ Public Class RuleTests
     <Fact()> _
     Public Sub RichFormattingAnchorsAddressesAndLinksAndKeepsBlankLines()
         ServiceFixture.UseOptions(rich:=True)
-        Dim id As String = send(New gAttach.Message("mailto:ann@example.com?body=Write+to+x.y@example.com%0A%0Asee+https://a.example.com/p?x=1%26y=2+or+www.example.org"))
+        Dim id As String = send(New gAttach.Message("mailto:ann@example.com?body=Write+to+x.y@example.museum%0A%0Asee+https://a.example.com/p?x=1%26y=2+or+www.example.org"))
         Dim body As String = ServiceFixture.Draft(id, "body")
-        Assert.Contains("<DIV>Write to <A href=""mailto:x.y@example.com"">x.y@example.com</A></DIV>", body)
+        Assert.Contains("<DIV>Write to <A href=""mailto:x.y@example.museum"">x.y@example.museum</A></DIV>", body)
         Assert.Contains("<DIV>&nbsp;</DIV>", body)
         Assert.Contains("<A href=""https://a.example.com/p?x=1&amp;y=2"">https://a.example.com/p?x=1&amp;y=2</A>", body)
         Assert.Contains("<A href=""http://www.example.org"">www.example.org</A>", body)

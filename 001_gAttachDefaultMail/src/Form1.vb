@@ -39,10 +39,9 @@ Public Class Form1
             End If
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, My.Application.Info.Title, MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
-            ' Runs on success or failure, so the form never shows and any error ends the run
-            ' silently.
+            ' Runs on success or failure, so the form never shows; an error is shown first.
             Application.Exit()
 
         End Try

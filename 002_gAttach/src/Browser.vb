@@ -65,7 +65,7 @@ Public Class Browser
                 RunSettings.WriteLog("Successfully logged in.")
                 ' The settings in the login response are parsed before doWork starts the save.
                 RunSettings.ParseConfig(ls.ResponseText)
-                lblStatus.Text = My.Resources.SavingMessage
+                Me.Invoke(New MethodInvoker(Sub() lblStatus.Text = My.Resources.SavingMessage))
                 RunSettings.WriteLog("About to perform message sending activity.")
 
                 Dim th As New Threading.Thread(AddressOf doWork)

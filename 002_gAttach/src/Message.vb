@@ -230,7 +230,7 @@ Public Class Message
     'email@domain.com or internationalalphanumeric@domain.com
     Private Function returnAddress(ByVal address As String) As String
         Dim r As Match
-        r = Regex.Match(address, "\b[A-Z0-9._%+-]+@[A-Z0-9.-]+\.[A-Z]{2,4}\b", RegexOptions.IgnoreCase)
+        r = Regex.Match(address, "\b[A-Z0-9._%+-]+@[A-Z0-9.-]+\.[A-Z]{2,}\b", RegexOptions.IgnoreCase)
         If r.Success Then
             Return r.Value
         Else
@@ -361,7 +361,7 @@ Public Class Message
         rawResult = sb.ToString()
 
         'Find email addresses, to anchor them
-        matches = Regex.Matches(rawResult, "[\w-\.]+@([\w-]+\.)+[\w-]{2,4}", RegexOptions.IgnoreCase)
+        matches = Regex.Matches(rawResult, "[\w-\.]+@([\w-]+\.)+[\w-]{2,}", RegexOptions.IgnoreCase)
         ' Matches are replaced from last to first, because each anchor is longer than the text it
         ' replaces. Working backwards keeps the Index of the earlier matches still waiting valid.
         For ndex = matches.Count - 1 To 0 Step -1
