@@ -7,10 +7,10 @@ Public Class Browser
     ''' then inbox, then draft, and the network check only for whatever remains. /OPTIONS is matched
     ''' case-sensitively, unlike /MAILTO.
     ''' </summary>
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Browser_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         RunSettings.WriteLog(RunSettings.SystemDescription)
-        RunSettings.WriteLog("Entering Form1_Load.")
+        RunSettings.WriteLog("Entering Browser_Load.")
 
         For Each a As String In My.Application.CommandLineArgs
             RunSettings.WriteLog("Argument: " & a)
@@ -146,7 +146,7 @@ Public Class Browser
     End Sub
 
     ''' <summary>
-    ''' The argument checks match Form1_Load. A /MAILTO pair uses the second argument, a bare
+    ''' The argument checks match Browser_Load. A /MAILTO pair uses the second argument, a bare
     ''' mailto: link uses the first, and anything else builds an empty Message.
     ''' </summary>
     Private Sub doWork()
