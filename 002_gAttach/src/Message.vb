@@ -3,7 +3,7 @@ Imports System.IO
 Imports System.Web
 Imports System.Xml
 Imports System.Text.RegularExpressions
-Imports System.windows.Forms
+Imports System.Windows.Forms
 
 Public Class Message
     Private m_messageId As String = Nothing
@@ -47,8 +47,8 @@ Public Class Message
     'and gets the Google Mail draft Id, for later access.
     Public Sub Send()
         RunSettings.WriteLog("Entering Send.")
-        Dim returnedUri As String, draftmatch As Match
-        returnedUri = m_post.Send
+        Dim draftmatch As Match
+        m_post.Send()
 
         ' The draft id is read from m_post.URI after the post, not from the returned value. For
         ' "...?draft=abc&x=1" it yields "abc". With no "draft=" present, MessageID stays Nothing.
@@ -171,8 +171,8 @@ Public Class Message
         End If
 
         'Pass reformatted body to Gmail
-        Dim reformatted As XmlElement
-        reformatted = root.SelectSingleNode("text")
+        Dim node As XmlElement
+        node = root.SelectSingleNode("text")
 
         If wasWinDefaultText And RunSettings.SuppressWindowsContent Then
             RunSettings.WriteLog("Empty body.")
@@ -183,12 +183,12 @@ Public Class Message
                 m_post.AddFormValue("ishtml", "1")
             End If
         ElseIf RunSettings.RichFormatting Then
-            RunSettings.WriteLog("Rich body: " + reformatted.InnerText)
-            m_post.AddFormValue("body", Me.plain2HTML(reformatted.InnerText))
+            RunSettings.WriteLog("Rich body: " + node.InnerText)
+            m_post.AddFormValue("body", Me.plain2HTML(node.InnerText))
             m_post.AddFormValue("ishtml", "1")
         Else
-            RunSettings.WriteLog("Text body: " + reformatted.InnerText)
-            m_post.AddFormValue("body", reformatted.InnerText)
+            RunSettings.WriteLog("Text body: " + node.InnerText)
+            m_post.AddFormValue("body", node.InnerText)
         End If
 
         'Now add any and all file attachments to Gmail
@@ -201,19 +201,19 @@ Public Class Message
         ' equal to AttachTotalSize is allowed; the file that pushes it over aborts the whole
         ' message, and files before it have already been added to m_post.
         Dim totalAttachmentSize As Integer = 0
-        For Each reformatted In attachlist
+        For Each node In attachlist
             Try
-                Dim fine As New FileInfo(reformatted.InnerText)
-                If fine.Exists Then
-                    totalAttachmentSize += CInt(fine.Length)
+                Dim attachmentFile As New FileInfo(node.InnerText)
+                If attachmentFile.Exists Then
+                    totalAttachmentSize += CInt(attachmentFile.Length)
                     If totalAttachmentSize > RunSettings.AttachTotalSize Then
                         RunSettings.WriteLog("totalAttachmentSize: " + totalAttachmentSize.ToString)
                         RunSettings.WriteLog("RunSettings.AttachTotalSize: " + RunSettings.AttachTotalSize.ToString)
 
                         Throw New ManagedException(My.Resources.ExceedsMaximumSize)
                     Else
-                        RunSettings.WriteLog("Adding: " + reformatted.InnerText)
-                        m_post.AddFile(reformatted.InnerText)
+                        RunSettings.WriteLog("Adding: " + node.InnerText)
+                        m_post.AddFile(node.InnerText)
                     End If
                 Else
                     Throw New ManagedException(errorText)
@@ -221,7 +221,7 @@ Public Class Message
             Catch ex As ArgumentException
                 Throw New ManagedException(errorText)
             End Try
-        Next reformatted
+        Next node
 
     End Sub
 
@@ -280,9 +280,9 @@ Public Class Message
             bccArray = strTemp.Split(";"c)
         End If
         ' A Nothing array gives "", so the field is always posted.
-        toString = gAttach.Message.merge(toArray)
-        ccString = gAttach.Message.merge(ccArray)
-        bccString = gAttach.Message.merge(bccArray)
+        toString = merge(toArray)
+        ccString = merge(ccArray)
+        bccString = merge(bccArray)
 
         m_post.AddFormValue("to", toString)
         m_post.AddFormValue("cc", ccString)
@@ -340,7 +340,7 @@ Public Class Message
         Dim anchoredEmail As String
         Dim anchoredWebsite As String
         Dim anchoredWWW As String
-        Dim ndex As Integer
+        Dim index As Integer
         Dim matches As MatchCollection
 
         line = sReader.ReadLine()
@@ -364,36 +364,36 @@ Public Class Message
         matches = Regex.Matches(rawResult, "[\w-\.]+@([\w-]+\.)+[\w-]{2,}", RegexOptions.IgnoreCase)
         ' Matches are replaced from last to first, because each anchor is longer than the text it
         ' replaces. Working backwards keeps the Index of the earlier matches still waiting valid.
-        For ndex = matches.Count - 1 To 0 Step -1
-            Dim m As Match = matches(ndex)
+        For index = matches.Count - 1 To 0 Step -1
+            Dim m As Match = matches(index)
             If m.Success Then
                 anchoredEmail = "<A href=""mailto:" + m.Value + """>" + m.Value + "</A>"
                 rawResult = rawResult.Remove(m.Index, m.Length)
                 rawResult = rawResult.Insert(m.Index, anchoredEmail)
             End If
-        Next ndex
+        Next index
 
         'Find websites (that start with http, ftp or https, to anchor them
         matches = Regex.Matches(rawResult, "(http|ftp|https):\/\/[\w\-_]+(\.[\w\-_]+)+([\w\-\.,@?^=%&amp;:/~\+#]*[\w\-\@?^=%&amp;/~\+#])?", RegexOptions.IgnoreCase)
-        For ndex = matches.Count - 1 To 0 Step -1
-            Dim m As Match = matches(ndex)
+        For index = matches.Count - 1 To 0 Step -1
+            Dim m As Match = matches(index)
             If m.Success Then
                 anchoredWebsite = "<A href=""" + m.Value + """>" + m.Value + "</A>"
                 rawResult = rawResult.Remove(m.Index, m.Length)
                 rawResult = rawResult.Insert(m.Index, anchoredWebsite)
             End If
-        Next ndex
+        Next index
 
         'Find websites (without protocol) to anchor them
         matches = Regex.Matches(rawResult, "(?<=[^\/])www\.[^\s<]+", RegexOptions.IgnoreCase)
-        For ndex = matches.Count - 1 To 0 Step -1
-            Dim m As Match = matches(ndex)
+        For index = matches.Count - 1 To 0 Step -1
+            Dim m As Match = matches(index)
             If m.Success Then
                 anchoredWWW = "<A href=""http://" + m.Value + """>" + m.Value + "</A>"
                 rawResult = rawResult.Remove(m.Index, m.Length)
                 rawResult = rawResult.Insert(m.Index, anchoredWWW)
             End If
-        Next ndex
+        Next index
 
         RunSettings.WriteLog("Result: " + rawResult)
         Return rawResult
